@@ -1,0 +1,1 @@
+// Keyboard input codes: playback sends no input, so nothing here is called.

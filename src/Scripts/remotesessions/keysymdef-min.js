@@ -1,0 +1,1 @@
+// X keysym definitions: playback sends no input, so nothing here is called.

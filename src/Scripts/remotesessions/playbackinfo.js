@@ -1,0 +1,3 @@
+function showPlaybackTime(time, duration) {
+    document.getElementById('seekpos').style.width = (100 * time / duration) + '%';
+}

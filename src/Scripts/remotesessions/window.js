@@ -1,0 +1,1 @@
+// Window handling of live sessions: playback calls nothing here.
